@@ -7,7 +7,7 @@ Imports Microsoft.Win32
 ''' Holds shared state in public fields. The export routines change gs_FormName, gs_Seconds,
 ''' gs_Count, gs_StartDate and gs_EndDate as a side effect.
 ''' </summary>
-Module mdlGeneralModule
+Public Module mdlGeneralModule
 
     'Declare strings used to build up an xml string for report processing
     Public gs_ConnectionString As String
