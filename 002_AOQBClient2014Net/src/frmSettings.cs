@@ -7,6 +7,7 @@ using Microsoft.VisualBasic.CompilerServices;
 using Infragistics.Win.UltraWinGrid;
 using Infragistics.Win.UltraWinEditors;
 using Infragistics.Win.UltraWinTabControl;
+using BQInstrument2014;
 
 namespace AOQBClient2014Net
 {
@@ -538,7 +539,7 @@ namespace AOQBClient2014Net
 						// Every argument is passed by ref, so the values are read back into the
 						// form afterwards. A change made by the helper to the value or to the
 						// section name would move or rename the form.
-						mdlGProc.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
+						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
                         this.Top = Conversions.ToInteger(vKeyValue);
 						this.Name = strConnString;
 
@@ -546,7 +547,7 @@ namespace AOQBClient2014Net
 						strConnString = this.Name;
 						strKeyName = "Height";
 						vKeyValue = this.Height;
-						mdlGProc.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
+						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
                         this.Height= Conversions.ToInteger(vKeyValue);
 						this.Name = strConnString;
 
@@ -554,7 +555,7 @@ namespace AOQBClient2014Net
 						strConnString = this.Name;
 						strKeyName = "Width";
 						vKeyValue = this.Width;
-						mdlGProc.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
+						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
                         this.Width = Conversions.ToInteger(vKeyValue);
 						this.Name = strConnString;
 
@@ -562,7 +563,7 @@ namespace AOQBClient2014Net
 						strConnString = this.Name;
 						strKeyName = "Left";
 						vKeyValue = this.Left;
-						mdlGProc.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
+						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
                         this.Left = Conversions.ToInteger(vKeyValue);
 						this.Name = strConnString;
 
@@ -572,7 +573,7 @@ namespace AOQBClient2014Net
 						// State "0" here and "2" below are the only values Load tests for: "2"
 						// restores maximized, and anything else restores the saved bounds.
 						vKeyValue = "0";
-						mdlGProc.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
+						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
 						this.Name = strConnString;
 					}
 
@@ -582,7 +583,7 @@ namespace AOQBClient2014Net
 						strConnString = this.Name;
 						strKeyName = "State";
 						vKeyValue = "2";
-						mdlGProc.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
+						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
 						this.Name = strConnString;
 					}
 				}
@@ -631,7 +632,7 @@ namespace AOQBClient2014Net
 					mdlGProc.gp_cnGlobal(true);
 				} catch (Exception ex) {
 					m_blnErrOccured = true;
-					mdlGProc.gp_ExceptionHandler(ref ex, false);
+					mdlGeneralModule.gp_ExceptionHandler(ref ex, false);
 				}
 			} finally {
 				blnIsLoading = false;
@@ -644,11 +645,11 @@ namespace AOQBClient2014Net
 			mdlGProc.gp_GetDefaultXY(this.Width, this.Height, ref intDefaultX, ref intDefaultY);
 
 			//restore state of the form to what it was when closed
-			if (Conversions.ToString(mdlGProc.gf_GetRegSetting("AOQB2014", this.Name, "State", "0")) != "2") {
+			if (Conversions.ToString(mdlGeneralModule.gf_GetRegSetting("AOQB2014", this.Name, "State", "0")) != "2") {
 				// Each saved value falls back to a default, so a first run uses the computed
 				// position and the designer size. For example, with nothing saved and defaults of
 				// 100,50, a 800x600 form opens at 100,50 with size 800x600.
-				this.SetBounds(Conversions.ToInteger(mdlGProc.gf_GetRegSetting("AOQB2014", this.Name, "Left", Conversions.ToString(intDefaultX))), Conversions.ToInteger(mdlGProc.gf_GetRegSetting("AOQB2014", this.Name, "Top", Conversions.ToString(intDefaultY))), Conversions.ToInteger(mdlGProc.gf_GetRegSetting("AOQB2014", this.Name, "Width", this.Width.ToString())), Conversions.ToInteger(mdlGProc.gf_GetRegSetting("AOQB2014", this.Name, "height", this.Height.ToString())));
+				this.SetBounds(Conversions.ToInteger(mdlGeneralModule.gf_GetRegSetting("AOQB2014", this.Name, "Left", Conversions.ToString(intDefaultX))), Conversions.ToInteger(mdlGeneralModule.gf_GetRegSetting("AOQB2014", this.Name, "Top", Conversions.ToString(intDefaultY))), Conversions.ToInteger(mdlGeneralModule.gf_GetRegSetting("AOQB2014", this.Name, "Width", this.Width.ToString())), Conversions.ToInteger(mdlGeneralModule.gf_GetRegSetting("AOQB2014", this.Name, "Height", this.Height.ToString())));
 				// DoEvents lets the new bounds be processed before the lists are filled.
 				Application.DoEvents();
 			} else {

@@ -45,7 +45,7 @@ namespace AOQBSmartMatch2014
 			// the saved bounds, with defaults of 0,0 for position and 750x550 for size when no
 			// value is stored.
 			if (!(System.Convert.ToString(clsProcs.funGetRegValue("AO2014", this.Name, "State", "0")) == System.Convert.ToString("2"))) {
-				this.SetBounds(System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Left", "0")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Top", "0")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Width", "750")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "height", "550")));
+				this.SetBounds(System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Left", "0")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Top", "0")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Width", "750")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Height", "550")));
 			}
 			else {
 				this.WindowState = FormWindowState.Maximized;
