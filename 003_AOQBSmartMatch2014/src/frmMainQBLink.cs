@@ -12,6 +12,8 @@ using Infragistics.Win.UltraWinToolbars;
 using Infragistics.Shared;
 using Infragistics.Win;
 using Infragistics.Win.Misc;
+using AOQBClient2014Net;
+using BQInstrument2014;
 
 namespace AOQBSmartMatch2014
 {
@@ -44,8 +46,8 @@ namespace AOQBSmartMatch2014
 			// A stored State of "2" means the window closed maximized. Any other value restores
 			// the saved bounds, with defaults of 0,0 for position and 750x550 for size when no
 			// value is stored.
-			if (!(System.Convert.ToString(clsProcs.funGetRegValue("AO2014", this.Name, "State", "0")) == System.Convert.ToString("2"))) {
-				this.SetBounds(System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Left", "0")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Top", "0")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Width", "750")), System.Convert.ToInt32(clsProcs.funGetRegValue("AO2014", this.Name, "Height", "550")));
+			if (!(System.Convert.ToString(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "State", "0")) == System.Convert.ToString("2"))) {
+				this.SetBounds(System.Convert.ToInt32(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "Left", "0")), System.Convert.ToInt32(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "Top", "0")), System.Convert.ToInt32(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "Width", "750")), System.Convert.ToInt32(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "Height", "550")));
 			}
 			else {
 				this.WindowState = FormWindowState.Maximized;
@@ -54,15 +56,15 @@ namespace AOQBSmartMatch2014
 			// before the toolbar and grids are set up.
 			System.Windows.Forms.Application.DoEvents();
 			
-			// Only "Bottom" moves the toolbar; any other stored value leaves it at its designer
+			// Only Bottom, which Closed stores as its number, moves the toolbar; any other stored value leaves it at its designer
 			// position.
-			if (System.Convert.ToString(clsProcs.funGetRegValue("AO2014", this.Name, "DockedPosition", "Top")) == System.Convert.ToString("Bottom")) {
+			if (System.Convert.ToString(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "DockedPosition", "Top")) == System.Convert.ToString((int) Infragistics.Win.UltraWinToolbars.DockedPosition.Bottom)) {
 				TB.Toolbars[0].DockedPosition = Infragistics.Win.UltraWinToolbars.DockedPosition.Bottom;
 			}
 			
-			((StateButtonTool) TB.Tools["kAutoFit"]).Checked = System.Convert.ToBoolean(clsProcs.funGetRegValue("AO2014", this.Name, "kAutoFit", System.Convert.ToString(true)));
+			((StateButtonTool) TB.Tools["kAutoFit"]).Checked = System.Convert.ToBoolean(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "kAutoFit", System.Convert.ToString(true)));
 			
-			clsProcs.subSetTabs(tcLinkUnLink);
+			mdlGProc.gp_SetTabs(tcLinkUnLink);
 			subSetGridLayout();
 			subSetLabelColor();
 			
@@ -127,28 +129,28 @@ namespace AOQBSmartMatch2014
 				// The helper takes every argument by ref, so each value is copied back afterwards
 				// in case the helper changed it. The form name is written back as well, because it
 				// is the registry key.
-				clsProcs.subSetRegValue(ref argsection, ref argkey, ref argvalue, ref argdefaultvalue);
+				mdlGeneralModule.gf_SaveRegSetting(ref argsection, ref argkey, ref argvalue, ref argdefaultvalue);
 				this.Top = System.Convert.ToInt32(argdefaultvalue);
 				this.Name = argkey;
 				string argsection1 = "AO2014";
 				string argkey1 = this.Name;
 				string argvalue1 = "Height";
 				object argdefaultvalue1 = this.Height;
-				clsProcs.subSetRegValue(ref argsection1, ref argkey1, ref argvalue1, ref argdefaultvalue1);
+				mdlGeneralModule.gf_SaveRegSetting(ref argsection1, ref argkey1, ref argvalue1, ref argdefaultvalue1);
 				this.Height = System.Convert.ToInt32(argdefaultvalue1);
 				this.Name = argkey1;
 				string argsection2 = "AO2014";
 				string argkey2 = this.Name;
 				string argvalue2 = "Width";
 				object argdefaultvalue2 = this.Width;
-				clsProcs.subSetRegValue(ref argsection2, ref argkey2, ref argvalue2, ref argdefaultvalue2);
+				mdlGeneralModule.gf_SaveRegSetting(ref argsection2, ref argkey2, ref argvalue2, ref argdefaultvalue2);
 				this.Width = System.Convert.ToInt32(argdefaultvalue2);
 				this.Name = argkey2;
 				string argsection3 = "AO2014";
 				string argkey3 = this.Name;
 				string argvalue3 = "Left";
 				object argdefaultvalue3 = this.Left;
-				clsProcs.subSetRegValue(ref argsection3, ref argkey3, ref argvalue3, ref argdefaultvalue3);
+				mdlGeneralModule.gf_SaveRegSetting(ref argsection3, ref argkey3, ref argvalue3, ref argdefaultvalue3);
 				this.Left = System.Convert.ToInt32(argdefaultvalue3);
 				this.Name = argkey3;
 				string argsection4 = "AO2014";
@@ -158,7 +160,7 @@ namespace AOQBSmartMatch2014
 				// "2", and in that case the bounds are not saved, so the last normal bounds are
 				// kept.
 				object argdefaultvalue4 = "0";
-				clsProcs.subSetRegValue(ref argsection4, ref argkey4, ref argvalue4, ref argdefaultvalue4);
+				mdlGeneralModule.gf_SaveRegSetting(ref argsection4, ref argkey4, ref argvalue4, ref argdefaultvalue4);
 				this.Name = argkey4;
 			}
 			else if (this.WindowState == System.Windows.Forms.FormWindowState.Maximized) {
@@ -166,7 +168,7 @@ namespace AOQBSmartMatch2014
 				string argkey5 = this.Name;
 				string argvalue5 = "State";
 				object argdefaultvalue5 = "2";
-				clsProcs.subSetRegValue(ref argsection5, ref argkey5, ref argvalue5, ref argdefaultvalue5);
+				mdlGeneralModule.gf_SaveRegSetting(ref argsection5, ref argkey5, ref argvalue5, ref argdefaultvalue5);
 				this.Name = argkey5;
 			}
 			
@@ -175,7 +177,7 @@ namespace AOQBSmartMatch2014
 			string argvalue6 = "DockedPosition";
 			UltraToolbar toolbar = TB.Toolbars[0];
 			object argdefaultvalue6 = toolbar.DockedPosition;
-			clsProcs.subSetRegValue(ref argsection6, ref argkey6, ref argvalue6, ref argdefaultvalue6);
+			mdlGeneralModule.gf_SaveRegSetting(ref argsection6, ref argkey6, ref argvalue6, ref argdefaultvalue6);
 			// The position was boxed as the enum and may come back as another type, so it is
 			// converted through its integer value.
 			toolbar.DockedPosition = (Infragistics.Win.UltraWinToolbars.DockedPosition) System.Convert.ToInt32(argdefaultvalue6);
@@ -186,7 +188,7 @@ namespace AOQBSmartMatch2014
 			string argvalue7 = "kAutoFit";
 			StateButtonTool autoFitTool = (StateButtonTool) TB.Tools["kAutoFit"];
 			object argdefaultvalue7 = autoFitTool.Checked;
-			clsProcs.subSetRegValue(ref argsection7, ref argkey7, ref argvalue7, ref argdefaultvalue7);
+			mdlGeneralModule.gf_SaveRegSetting(ref argsection7, ref argkey7, ref argvalue7, ref argdefaultvalue7);
 			autoFitTool.Checked = System.Convert.ToBoolean(argdefaultvalue7);
 			this.Name = argkey7;
 			

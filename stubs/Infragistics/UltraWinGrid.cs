@@ -220,7 +220,8 @@ namespace Infragistics.Win.UltraWinGrid
 		protected override void OnCurrentCellChanged(EventArgs e)
 		{
 			base.OnCurrentCellChanged(e);
-			if (!syncing && CurrentRow != null) activeRow = new UltraGridRow(this, CurrentRow.Index);
+			// DataGridView also makes a first row current by itself when shown: only a user's choice counts.
+			if (!syncing && CurrentRow != null && ContainsFocus) activeRow = new UltraGridRow(this, CurrentRow.Index);
 		}
 
 		protected override void OnSelectionChanged(EventArgs e)
