@@ -33,12 +33,24 @@ namespace Infragistics.Win.UltraWinEditors
 
 		public List<DropDownEditorButton> ButtonsRight { get; } = new List<DropDownEditorButton>();
 
+		private ToolStripDropDown dropDown;
+
 		private void DropDown(DropDownEditorButton button)
 		{
-			ToolStripDropDown dropDown = new ToolStripDropDown { Padding = Padding.Empty };
-			dropDown.Items.Add(new ToolStripControlHost(button.Control) { AutoSize = false, Size = button.Control.Size });
-			dropDown.Closed += (sender, e) => AfterEditorButtonCloseUp?.Invoke(this, new EditorButtonEventArgs(button));
+			if (dropDown == null) {
+				dropDown = new ToolStripDropDown { Padding = Padding.Empty };
+				dropDown.Items.Add(new ToolStripControlHost(button.Control) { AutoSize = false, Size = button.Control.Size });
+				dropDown.Closed += (sender, e) => AfterEditorButtonCloseUp?.Invoke(this, new EditorButtonEventArgs(button));
+				// The drop-down stands outside the form: its control binds through the editor's context.
+				button.Control.BindingContext = BindingContext;
+			}
 			dropDown.Show(this, 0, Height);
+		}
+
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing) dropDown?.Dispose();
+			base.Dispose(disposing);
 		}
 	}
 }
