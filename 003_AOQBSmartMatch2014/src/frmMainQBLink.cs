@@ -56,8 +56,8 @@ namespace AOQBSmartMatch2014
 			// before the toolbar and grids are set up.
 			System.Windows.Forms.Application.DoEvents();
 			
-			// Only Bottom, which Closed stores as its number, moves the toolbar; any other stored value leaves it at its designer
-			// position.
+			// Only Bottom, which Closed stores as its number, moves the toolbar; any other stored
+			// value leaves it at its designer position.
 			if (System.Convert.ToString(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "DockedPosition", "Top")) == System.Convert.ToString((int) Infragistics.Win.UltraWinToolbars.DockedPosition.Bottom)) {
 				TB.Toolbars[0].DockedPosition = Infragistics.Win.UltraWinToolbars.DockedPosition.Bottom;
 			}
