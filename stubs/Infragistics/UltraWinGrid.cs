@@ -24,7 +24,6 @@ namespace Infragistics.Win.UltraWinGrid
 	{
 		internal readonly List<UltraGridColumn> columns = new List<UltraGridColumn>();
 
-		public UltraGridColumn this[int index] => columns[index];
 		public UltraGridBand Columns => this;
 		public UltraGridColumn this[string key] => columns.Find(c => c.Key == key);
 	}
@@ -87,7 +86,7 @@ namespace Infragistics.Win.UltraWinGrid
 		internal UltraGridRow(UltraGrid grid, int index) { this.grid = grid; Index = index; }
 
 		public int Index { get; }
-		public DataRowView ListObject => grid.View[Index];
+		internal DataRowView ListObject => grid.View[Index];
 		public CellsCollection Cells => new CellsCollection(ListObject);
 
 		public bool Selected {

@@ -89,7 +89,6 @@ namespace Infragistics.Win.UltraWinTree
 		internal TreeNodesCollection(TreeNodeCollection nodes) { this.nodes = nodes; }
 
 		public UltraTreeNode this[string key] => (UltraTreeNode) nodes[key];
-		public int Count => nodes.Count;
 
 		public UltraTreeNode Add(string key, string text)
 		{
