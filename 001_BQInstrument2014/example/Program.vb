@@ -25,8 +25,7 @@ Module Program
         Next
 
         gf_WriteRegistryToCSVFile()
-        gf_UploadFTPFile()
-        Console.WriteLine("CSV sent to " & gs_FTPHost)
+        Console.WriteLine(If(gf_UploadFTPFile(), "CSV sent to ", "CSV not sent to ") & gs_FTPHost)
 
         Dim json As String = gf_WriteRegistryToJSONStream()
         Console.WriteLine(gf_POSTUsageDataUsingWebAPI(args(1), json, UserName:=args(2), PassWord:=args(3)))

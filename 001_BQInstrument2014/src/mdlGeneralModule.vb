@@ -122,9 +122,12 @@ Public Module mdlGeneralModule
         ' Nothing is deleted unless the form's key exists. DeleteSubKeyTree also removes every key
         ' nested under it.
         If Not Rkey Is Nothing Then
+            Rkey.Close()
             R.DeleteSubKeyTree(Trim(FormName))
             R.Close()
             R = Nothing
+        ElseIf Not R Is Nothing Then
+            R.Close()
         End If
         Rkey = Nothing
 
@@ -238,7 +241,7 @@ Public Module mdlGeneralModule
 
                     Rkey.Close()
                 Else
-
+                    Rkey.Close()
                 End If
 
             Else
@@ -249,6 +252,9 @@ Public Module mdlGeneralModule
             MyCSVFileWriter.Close()
         Catch ex As Exception
 
+            If Not MyCSVFileWriter Is Nothing Then
+                MyCSVFileWriter.Close()
+            End If
             gp_ExceptionHandler(ex)
         End Try
         ''======================
@@ -319,6 +325,7 @@ Public Module mdlGeneralModule
                 End Using
 
             Catch ex As Exception
+                Return False
             Finally
                 fileStream.Close()
 
@@ -556,7 +563,8 @@ Public Module mdlGeneralModule
                     myJSONStreamWriter.WriteEndArray()
                     myJSONStreamWriter.Flush()
                     Rkey.Close()
-
+                Else
+                    Rkey.Close()
                 End If
 
             Else
@@ -566,10 +574,12 @@ Public Module mdlGeneralModule
         Catch ex As Exception
 
             gp_ExceptionHandler(ex)
+            Return String.Empty
         End Try
 
         ' When the Usage key is missing or has no subkeys, nothing is written, so the result is an
-        ' empty string rather than an empty array.
+        ' empty string rather than an empty array. A failure while writing also gives an empty
+        ' string, never part of an array.
         If strm.ToString.Length > 0 Then
 
             Return strm.ToString

@@ -96,6 +96,8 @@ Public Class GeneralModuleTests
             Dim sent As String() = Directory.GetFiles(folder, "*.csv")
             Assert.Single(sent)
             Assert.Contains("""P1""", File.ReadAllText(sent(0)))
+            gs_AuthPassword = "wrong"
+            Assert.False(gf_UploadFTPFile())
         Finally
             server.Kill()
             server.WaitForExit()

@@ -527,9 +527,13 @@ namespace AOQBClient2014Net
 
 				string strKeyName;
 				object vKeyValue;
-				// Size and position are stored only for a normal or minimized window. A maximized
-				// window stores only State, so the last normal bounds stay in the registry for the
-				// next restore.
+				// A minimized window is restored first, so the bounds saved below are its normal
+				// ones and not those of the minimized window.
+				if (this.WindowState == FormWindowState.Minimized) {
+					this.WindowState = FormWindowState.Normal;
+				}
+				// Size and position are stored only for a normal window. A maximized window stores
+				// only State, so the last normal bounds stay in the registry for the next restore.
 				if (this.WindowState != FormWindowState.Maximized) {
 					{
 						strAppName = "AOQB2014";
@@ -700,7 +704,7 @@ namespace AOQBClient2014Net
 
 			fb_DataHasChanged = false;
 
-			this.Visible = false;
+			this.Visible = true;
 			Cursor.Current = Cursors.Default;
 		}
 	}

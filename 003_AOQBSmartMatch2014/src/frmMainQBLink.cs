@@ -101,11 +101,11 @@ namespace AOQBSmartMatch2014
 				// because that method maps them to data modules by text.
 				mytool.Text = "Employees";
 				List = null;
-				this.dmSelected = mdlDecl.DataModule.Activity;
+				this.dmSelected = mdlDecl.DataModule.Employee;
 				
-				this.grdLinked.DataSource = mdlDecl.LinkedTables.Activity;
-				this.grdBQUnLinked.DataSource = mdlDecl.AOTables.Activity;
-				this.grdQuickBooksUnLinked.DataSource = mdlDecl.QBTables.Activity;
+				this.grdLinked.DataSource = mdlDecl.LinkedTables.Employee;
+				this.grdBQUnLinked.DataSource = mdlDecl.AOTables.Employee;
+				this.grdQuickBooksUnLinked.DataSource = mdlDecl.QBTables.Employee;
 				
 				this.blnIsLoading = false;
 			}
@@ -292,95 +292,96 @@ namespace AOQBSmartMatch2014
 			
 			UltraToolbarsManager setupmenu = this.TB;
 			// Refresh and the module list are disabled while data loads so neither can start
-			// another load or switch modules mid-load. They are enabled again at the end, which is
-			// reached only if nothing in between throws.
+			// another load or switch modules mid-load. They are enabled again at the end, also when
+			// something in between throws.
 			setupmenu.Tools["kRefresh"].SharedProps.Enabled = false;
 			setupmenu.Tools["kData"].SharedProps.Enabled = false;
 			setupmenu = null;
+			try {
+				string cMode = ((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim();
+				// Text that matches none of these cases leaves dmSelected unchanged, so the previous
+				// module is loaded again.
+				switch (cMode) {
+					case "Job Codes":
+						this.dmSelected = mdlDecl.DataModule.Activity;
+						break;
+					case "Account Codes":
+						this.dmSelected = mdlDecl.DataModule.Expense;
+						break;
+					case "Employees":
+						this.dmSelected = mdlDecl.DataModule.Employee;
+						break;
+					case "Clients":
+						this.dmSelected = mdlDecl.DataModule.Client;
+						break;
+					case "Vendors":
+						this.dmSelected = mdlDecl.DataModule.Vendor;
+						break;
+					case "Projects":
+						this.dmSelected = mdlDecl.DataModule.Project;
+						break;
+					case "Time records":
+						this.dmSelected = mdlDecl.DataModule.TimeEntry;
+						break;
+					case "Invoices":
+						this.dmSelected = mdlDecl.DataModule.Invoice;
+						break;
+					case "Payments":
+						this.dmSelected = mdlDecl.DataModule.Payment;
+						break;
+				}
 			
-			string cMode = ((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim();
-			// Text that matches none of these cases leaves dmSelected unchanged, so the previous
-			// module is loaded again.
-			switch (cMode) {
-				case "Job Codes":
-					this.dmSelected = mdlDecl.DataModule.Activity;
-					break;
-				case "Account Codes":
-					this.dmSelected = mdlDecl.DataModule.Expense;
-					break;
-				case "Employees":
-					this.dmSelected = mdlDecl.DataModule.Employee;
-					break;
-				case "Clients":
-					this.dmSelected = mdlDecl.DataModule.Client;
-					break;
-				case "Vendors":
-					this.dmSelected = mdlDecl.DataModule.Vendor;
-					break;
-				case "Projects":
-					this.dmSelected = mdlDecl.DataModule.Project;
-					break;
-				case "Time records":
-					this.dmSelected = mdlDecl.DataModule.TimeEntry;
-					break;
-				case "Invoices":
-					this.dmSelected = mdlDecl.DataModule.Invoice;
-					break;
-				case "Payments":
-					this.dmSelected = mdlDecl.DataModule.Payment;
-					break;
-			}
+				UltraGrid linkedGrid = this.grdLinked;
+				UltraGrid bqGrid = this.grdBQUnLinked;
+				UltraGrid qbGrid = this.grdQuickBooksUnLinked;
+				// Loads all three grids for the chosen module. They are passed by ref because the call
+				// may substitute grid objects.
+				clsBQQBProcs.funGetData(this.dmSelected, ref linkedGrid, ref bqGrid, ref qbGrid);
+				this.grdQuickBooksUnLinked = qbGrid;
+				this.grdBQUnLinked = bqGrid;
+				this.grdLinked = linkedGrid;
 			
-			UltraGrid linkedGrid = this.grdLinked;
-			UltraGrid bqGrid = this.grdBQUnLinked;
-			UltraGrid qbGrid = this.grdQuickBooksUnLinked;
-			// Loads all three grids for the chosen module. They are passed by ref because the call
-			// may substitute grid objects.
-			clsBQQBProcs.funGetData(this.dmSelected, ref linkedGrid, ref bqGrid, ref qbGrid);
-			this.grdQuickBooksUnLinked = qbGrid;
-			this.grdBQUnLinked = bqGrid;
-			this.grdLinked = linkedGrid;
-			
-			if (this.gbMatch.Visible) {
-				// A stored setting that is an empty string counts as false. Any other value goes
-				// through Convert.ToBoolean, which throws if the text is not "True" or "False" in
-				// any case.
-				if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-					flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)));
+				if (this.gbMatch.Visible) {
+					// A stored setting that is an empty string counts as false. Any other value goes
+					// through Convert.ToBoolean, which throws if the text is not "True" or "False" in
+					// any case.
+					if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)));
+					}
+					else {
+						flag = false;
+					}
+					this.chkAOMActive.Checked = flag;
+					// The handler is called directly because setting Checked to its current value does
+					// not raise the event. It is passed the box as sender, with null event args.
+					this.chkAOMActive_CheckedChanged(this.chkAOMActive, null);
 				}
-				else {
-					flag = false;
-				}
-				this.chkAOMActive.Checked = flag;
-				// The handler is called directly because setting Checked to its current value does
-				// not raise the event. It is passed the box as sender, with null event args.
-				this.chkAOMActive_CheckedChanged(this.chkAOMActive, null);
-			}
-			if (this.gbAOAUnmatch.Visible) {
-				if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-					flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)));
-				}
-				else {
-					flag = false;
-				}
-				this.chkAOUMActive.Checked = flag;
-				// The same handler serves all three boxes, with the box as sender.
-				this.chkAOMActive_CheckedChanged(this.chkAOUMActive, null);
+				if (this.gbAOAUnmatch.Visible) {
+					if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)));
+					}
+					else {
+						flag = false;
+					}
+					this.chkAOUMActive.Checked = flag;
+					// The same handler serves all three boxes, with the box as sender.
+					this.chkAOMActive_CheckedChanged(this.chkAOUMActive, null);
 				
-				if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-					flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)));
+					if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)));
+					}
+					else {
+						flag = false;
+					}
+					this.chkQBUMActive.Checked = flag;
+					this.chkAOMActive_CheckedChanged(this.chkQBUMActive, null);
 				}
-				else {
-					flag = false;
-				}
-				this.chkQBUMActive.Checked = flag;
-				this.chkAOMActive_CheckedChanged(this.chkQBUMActive, null);
+			} finally {
+				UltraToolbarsManager setupmenu1 = this.TB;
+				setupmenu1.Tools["kRefresh"].SharedProps.Enabled = true;
+				setupmenu1.Tools["kData"].SharedProps.Enabled = true;
+				setupmenu1 = null;
 			}
-			
-			UltraToolbarsManager setupmenu1 = this.TB;
-			setupmenu1.Tools["kRefresh"].SharedProps.Enabled = true;
-			setupmenu1.Tools["kData"].SharedProps.Enabled = true;
-			setupmenu1 = null;
 		}
 		
 		private void frmMainQBLink_Closing(System.Object eventSender, System.ComponentModel.CancelEventArgs eventArgs)

@@ -33,7 +33,7 @@ namespace AOQBSmartMatch2014
 			}
 
 			public DataTable this[DataModule dmModule] => m_dicTables[dmModule];
-			public DataTable Activity => this[DataModule.Activity];
+			public DataTable Employee => this[DataModule.Employee];
 		}
 
 		// The matched pairs, the AO records with no pair and the QuickBooks records with no pair.

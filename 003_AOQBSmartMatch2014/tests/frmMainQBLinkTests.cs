@@ -173,6 +173,9 @@ namespace AOQBSmartMatch2014.Tests
 			Assert.True(Field<CheckBox>(form, "chkAOUMActive").Checked);
 			Assert.False(Field<CheckBox>(form, "chkQBUMActive").Checked);
 			Assert.Equal(2, Field<UltraGrid>(form, "grdBQUnLinked").Rows.Count);
+			clsProcs.subSetDbValue("Employees", "chkQBUMActive_ACTIVE", "", "yes");
+			Assert.Throws<FormatException>(() => Click(form, "kRefresh"));
+			Assert.True(Field<UltraToolbarsManager>(form, "TB").Tools["kRefresh"].SharedProps.Enabled);
 			form.Close();
 		}
 
