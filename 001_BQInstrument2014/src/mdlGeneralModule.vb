@@ -239,10 +239,10 @@ Public Module mdlGeneralModule
 
                     Next
 
-                    Rkey.Close()
                 Else
-                    Rkey.Close()
+
                 End If
+                Rkey.Close()
 
             Else
 
@@ -562,10 +562,9 @@ Public Module mdlGeneralModule
 
                     myJSONStreamWriter.WriteEndArray()
                     myJSONStreamWriter.Flush()
-                    Rkey.Close()
-                Else
-                    Rkey.Close()
+
                 End If
+                Rkey.Close()
 
             Else
 
