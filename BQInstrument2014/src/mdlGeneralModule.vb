@@ -113,7 +113,7 @@ Public Module mdlGeneralModule
     'general function for deleting a registry setting
     Public Sub gp_DeleteKeys(ByVal AppCode As String, ByVal FormName As String)
         Dim R As RegistryKey
-        Dim mKey, mValue, BaseRegKey As String
+        Dim mKey, BaseRegKey As String
         Dim Rkey As RegistryKey
         BaseRegKey = "SOFTWARE\BRINOMEX\" & AppCode
         R = Registry.CurrentUser.OpenSubKey(BaseRegKey, True)
@@ -174,8 +174,8 @@ Public Module mdlGeneralModule
                     MyCSVFileWriter = CSVFileInfo.CreateText()
 
                     'add the csv file header
-                    Dim CVSFileHeader As String = "ProductCode,ModuleID,Seconds,Count,StartDate,EndDate,CompanyName,LogDate,LicenseKey,ProductVersion,DataProvider"
-                    MyCSVFileWriter.WriteLine(CVSFileHeader)
+                    Dim CSVFileHeader As String = "ProductCode,ModuleID,Seconds,Count,StartDate,EndDate,CompanyName,LogDate,LicenseKey,ProductVersion,DataProvider"
+                    MyCSVFileWriter.WriteLine(CSVFileHeader)
                     MyCSVFileWriter.Flush()
 
                 Catch ex As System.IO.IOException
@@ -194,7 +194,6 @@ Public Module mdlGeneralModule
                 If Rkey.SubKeyCount > 0 Then 'there are registry keys
 
                     Dim forms As String() = Rkey.GetSubKeyNames
-                    Dim i As Integer = 0
                     Dim s As String
                     For Each s In forms
                         ' The gs_ fields are overwritten for each form. After the loop they hold
@@ -239,12 +238,8 @@ Public Module mdlGeneralModule
 
                     Next
 
-                Else
-
                 End If
                 Rkey.Close()
-
-            Else
 
             End If
 
@@ -318,9 +313,9 @@ Public Module mdlGeneralModule
                         ' The loop stops on the first read that returns fewer than 2048 bytes. A
                         ' file whose length is an exact multiple of 2048 ends with a read of 0,
                         ' and writing 0 bytes sends nothing.
-                        readCount = fileStream.Read(buffer, 0, 2048)
+                        readCount = fileStream.Read(buffer, 0, buffer.Length)
                         ftpWRequestStream.Write(buffer, 0, readCount)
-                    Loop While readCount >= 2048
+                    Loop While readCount >= buffer.Length
                     ftpWRequestStream.Close()
                 End Using
 
@@ -400,7 +395,7 @@ Public Module mdlGeneralModule
         USVDate = outDate
         'No Universal Time Zone conversion is necessary here
         If IsLongDate Then
-            USVDate = outDate & " " & inDate.ToLongTimeString.ToString
+            USVDate = outDate & " " & inDate.ToLongTimeString
             ' ToLongTimeString follows the current culture, so the separator is changed to ":" to
             ' keep the output in the same shape on every machine.
             If System.Globalization.DateTimeFormatInfo.CurrentInfo.TimeSeparator <> ":" Then
@@ -422,7 +417,6 @@ Public Module mdlGeneralModule
                                                 Optional ByVal Domain As String = "", Optional ByVal UserName As String = "", _
                                                 Optional ByVal PassWord As String = "", Optional ByVal pTimeOut As Int16 = 2000) As String
         Try
-            Dim data As Byte() = New Byte(999) {}
             Dim returnValue As String = Nothing
 
             Dim request As WebRequest = WebRequest.Create(URL)
@@ -500,10 +494,9 @@ Public Module mdlGeneralModule
                 If Rkey.SubKeyCount > 0 Then 'there are registry keys
 
                     Dim forms As String() = Rkey.GetSubKeyNames
-                    Dim i As Integer = 0
                     Dim s As String
 
-                    'write the the array start character to indicate that this is a JSON array
+                    'write the array start character to indicate that this is a JSON array
                     myJSONStreamWriter.WriteStartArray()
 
                     For Each s In forms
@@ -565,8 +558,6 @@ Public Module mdlGeneralModule
 
                 End If
                 Rkey.Close()
-
-            Else
 
             End If
 
