@@ -523,7 +523,7 @@ namespace AOQBClient2014Net
 				objQB = null;
 
 				string strAppName;
-				string strConnString;
+				string strSectionName;
 
 				string strKeyName;
 				object vKeyValue;
@@ -535,65 +535,59 @@ namespace AOQBClient2014Net
 				// Size and position are stored only for a normal window. A maximized window stores
 				// only State, so the last normal bounds stay in the registry for the next restore.
 				if (this.WindowState != FormWindowState.Maximized) {
-					{
-						strAppName = "AOQB2014";
-						strConnString = this.Name;
-						strKeyName = "Top";
-						vKeyValue = this.Top;
-						// Every argument is passed by ref, so the values are read back into the
-						// form afterwards. A change made by the helper to the value or to the
-						// section name would move or rename the form.
-						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
-                        this.Top = Conversions.ToInteger(vKeyValue);
-						this.Name = strConnString;
+					strAppName = "AOQB2014";
+					strSectionName = this.Name;
+					strKeyName = "Top";
+					vKeyValue = this.Top;
+					// Every argument is passed by ref, so the values are read back into the
+					// form afterwards. A change made by the helper to the value or to the
+					// section name would move or rename the form.
+					mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+					this.Top = Conversions.ToInteger(vKeyValue);
+					this.Name = strSectionName;
 
-						strAppName = "AOQB2014";
-						strConnString = this.Name;
-						strKeyName = "Height";
-						vKeyValue = this.Height;
-						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
-                        this.Height= Conversions.ToInteger(vKeyValue);
-						this.Name = strConnString;
+					strAppName = "AOQB2014";
+					strSectionName = this.Name;
+					strKeyName = "Height";
+					vKeyValue = this.Height;
+					mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+					this.Height = Conversions.ToInteger(vKeyValue);
+					this.Name = strSectionName;
 
-						strAppName = "AOQB2014";
-						strConnString = this.Name;
-						strKeyName = "Width";
-						vKeyValue = this.Width;
-						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
-                        this.Width = Conversions.ToInteger(vKeyValue);
-						this.Name = strConnString;
+					strAppName = "AOQB2014";
+					strSectionName = this.Name;
+					strKeyName = "Width";
+					vKeyValue = this.Width;
+					mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+					this.Width = Conversions.ToInteger(vKeyValue);
+					this.Name = strSectionName;
 
-						strAppName = "AOQB2014";
-						strConnString = this.Name;
-						strKeyName = "Left";
-						vKeyValue = this.Left;
-						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
-                        this.Left = Conversions.ToInteger(vKeyValue);
-						this.Name = strConnString;
+					strAppName = "AOQB2014";
+					strSectionName = this.Name;
+					strKeyName = "Left";
+					vKeyValue = this.Left;
+					mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+					this.Left = Conversions.ToInteger(vKeyValue);
+					this.Name = strSectionName;
 
-						strAppName = "AOQB2014";
-						strConnString = this.Name;
-						strKeyName = "State";
-						// State "0" here and "2" below are the only values Load tests for: "2"
-						// restores maximized, and anything else restores the saved bounds.
-						vKeyValue = "0";
-						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
-						this.Name = strConnString;
-					}
-
+					strAppName = "AOQB2014";
+					strSectionName = this.Name;
+					strKeyName = "State";
+					// State "0" here and "2" below are the only values Load tests for: "2"
+					// restores maximized, and anything else restores the saved bounds.
+					vKeyValue = "0";
+					mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+					this.Name = strSectionName;
 				} else if (this.WindowState == FormWindowState.Maximized) {
-					{
-						strAppName = "AOQB2014";
-						strConnString = this.Name;
-						strKeyName = "State";
-						vKeyValue = "2";
-						mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strConnString, ref strKeyName, ref vKeyValue);
-						this.Name = strConnString;
-					}
+					strAppName = "AOQB2014";
+					strSectionName = this.Name;
+					strKeyName = "State";
+					vKeyValue = "2";
+					mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+					this.Name = strSectionName;
 				}
 
 			} catch (Exception) {
-				
 			}
 		}
 
@@ -673,10 +667,10 @@ namespace AOQBClient2014Net
 
 			chkIgnoreLastSync.Visible = true;
 			Cursor.Current = Cursors.WaitCursor;
-			
+
 			// A company file path that is already shown is kept, and only an empty box takes the
 			// connected file name.
-			if ((txtQBDB.Text == "")) {
+			if (txtQBDB.Text == "") {
 				txtQBDB.Text = fs_CompanyFileName;
 			}
 
