@@ -57,7 +57,7 @@ namespace AOQBSmartMatch2014
 				dtTable.DefaultView.RowFilter = chk.Checked ? "Active = true" : "";
 			}
 			if (e != null && !blnIsLoading) {
-				clsProcs.subSetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), chk.Name + "_ACTIVE", "", chk.Checked.ToString());
+				clsProcs.subSetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), chk.Name + "_ACTIVE", "", chk.Checked.ToString());
 			}
 		}
 	}

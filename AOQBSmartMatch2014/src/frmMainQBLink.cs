@@ -46,7 +46,7 @@ namespace AOQBSmartMatch2014
 			// A stored State of "2" means the window closed maximized. Any other value restores
 			// the saved bounds, with defaults of 0,0 for position and 750x550 for size when no
 			// value is stored.
-			if (!(System.Convert.ToString(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "State", "0")) == System.Convert.ToString("2"))) {
+			if (System.Convert.ToString(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "State", "0")) != "2") {
 				this.SetBounds(System.Convert.ToInt32(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "Left", "0")), System.Convert.ToInt32(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "Top", "0")), System.Convert.ToInt32(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "Width", "750")), System.Convert.ToInt32(mdlGeneralModule.gf_GetRegSetting("AO2014", this.Name, "Height", "550")));
 			}
 			else {
@@ -81,12 +81,11 @@ namespace AOQBSmartMatch2014
 			
 			// If the link tables cannot be created, the form closes and blnIsLoading keeps its
 			// earlier value.
-			if ((clsBQQBProcs.funCreateTables() == false)) {
+			if (!clsBQQBProcs.funCreateTables()) {
 				this.Close();
 			}
 			else {
-				ComboBoxTool mytool = new ComboBoxTool("Modules");
-				mytool = ((ComboBoxTool) (TB.Tools["kData"]));
+				ComboBoxTool mytool = (ComboBoxTool) TB.Tools["kData"];
 				Infragistics.Win.ValueListItemsCollection List = mytool.ValueList.ValueListItems;
 				List.Add("Employees");
 				List.Add("Vendors");
@@ -100,7 +99,6 @@ namespace AOQBSmartMatch2014
 				// The list names added here must match the cases in subRefreshGrids exactly,
 				// because that method maps them to data modules by text.
 				mytool.Text = "Employees";
-				List = null;
 				this.dmSelected = mdlDecl.DataModule.Employee;
 				
 				this.grdLinked.DataSource = mdlDecl.LinkedTables.Employee;
@@ -113,6 +111,10 @@ namespace AOQBSmartMatch2014
 		
 		private void frmMain_Closed(System.Object eventSender, System.EventArgs eventArgs)
 		{
+			string strAppName;
+			string strSectionName;
+			string strKeyName;
+			object vKeyValue;
 			System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor;
 			
 			// Un-minimizes before saving so the bounds read below belong to the restored window,
@@ -122,75 +124,75 @@ namespace AOQBSmartMatch2014
 			}
 			
 			if (this.WindowState != System.Windows.Forms.FormWindowState.Maximized) {
-				string argsection = "AO2014";
-				string argkey = this.Name;
-				string argvalue = "Top";
-				object argdefaultvalue = this.Top;
+				strAppName = "AO2014";
+				strSectionName = this.Name;
+				strKeyName = "Top";
+				vKeyValue = this.Top;
 				// The helper takes every argument by ref, so each value is copied back afterwards
 				// in case the helper changed it. The form name is written back as well, because it
 				// is the registry key.
-				mdlGeneralModule.gf_SaveRegSetting(ref argsection, ref argkey, ref argvalue, ref argdefaultvalue);
-				this.Top = System.Convert.ToInt32(argdefaultvalue);
-				this.Name = argkey;
-				string argsection1 = "AO2014";
-				string argkey1 = this.Name;
-				string argvalue1 = "Height";
-				object argdefaultvalue1 = this.Height;
-				mdlGeneralModule.gf_SaveRegSetting(ref argsection1, ref argkey1, ref argvalue1, ref argdefaultvalue1);
-				this.Height = System.Convert.ToInt32(argdefaultvalue1);
-				this.Name = argkey1;
-				string argsection2 = "AO2014";
-				string argkey2 = this.Name;
-				string argvalue2 = "Width";
-				object argdefaultvalue2 = this.Width;
-				mdlGeneralModule.gf_SaveRegSetting(ref argsection2, ref argkey2, ref argvalue2, ref argdefaultvalue2);
-				this.Width = System.Convert.ToInt32(argdefaultvalue2);
-				this.Name = argkey2;
-				string argsection3 = "AO2014";
-				string argkey3 = this.Name;
-				string argvalue3 = "Left";
-				object argdefaultvalue3 = this.Left;
-				mdlGeneralModule.gf_SaveRegSetting(ref argsection3, ref argkey3, ref argvalue3, ref argdefaultvalue3);
-				this.Left = System.Convert.ToInt32(argdefaultvalue3);
-				this.Name = argkey3;
-				string argsection4 = "AO2014";
-				string argkey4 = this.Name;
-				string argvalue4 = "State";
+				mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+				this.Top = System.Convert.ToInt32(vKeyValue);
+				this.Name = strSectionName;
+				strAppName = "AO2014";
+				strSectionName = this.Name;
+				strKeyName = "Height";
+				vKeyValue = this.Height;
+				mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+				this.Height = System.Convert.ToInt32(vKeyValue);
+				this.Name = strSectionName;
+				strAppName = "AO2014";
+				strSectionName = this.Name;
+				strKeyName = "Width";
+				vKeyValue = this.Width;
+				mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+				this.Width = System.Convert.ToInt32(vKeyValue);
+				this.Name = strSectionName;
+				strAppName = "AO2014";
+				strSectionName = this.Name;
+				strKeyName = "Left";
+				vKeyValue = this.Left;
+				mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+				this.Left = System.Convert.ToInt32(vKeyValue);
+				this.Name = strSectionName;
+				strAppName = "AO2014";
+				strSectionName = this.Name;
+				strKeyName = "State";
 				// "0" marks a normal window on the next load. Only the maximized branch writes
 				// "2", and in that case the bounds are not saved, so the last normal bounds are
 				// kept.
-				object argdefaultvalue4 = "0";
-				mdlGeneralModule.gf_SaveRegSetting(ref argsection4, ref argkey4, ref argvalue4, ref argdefaultvalue4);
-				this.Name = argkey4;
+				vKeyValue = "0";
+				mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+				this.Name = strSectionName;
 			}
 			else if (this.WindowState == System.Windows.Forms.FormWindowState.Maximized) {
-				string argsection5 = "AO2014";
-				string argkey5 = this.Name;
-				string argvalue5 = "State";
-				object argdefaultvalue5 = "2";
-				mdlGeneralModule.gf_SaveRegSetting(ref argsection5, ref argkey5, ref argvalue5, ref argdefaultvalue5);
-				this.Name = argkey5;
+				strAppName = "AO2014";
+				strSectionName = this.Name;
+				strKeyName = "State";
+				vKeyValue = "2";
+				mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+				this.Name = strSectionName;
 			}
 			
-			string argsection6 = "AO2014";
-			string argkey6 = this.Name;
-			string argvalue6 = "DockedPosition";
+			strAppName = "AO2014";
+			strSectionName = this.Name;
+			strKeyName = "DockedPosition";
 			UltraToolbar toolbar = TB.Toolbars[0];
-			object argdefaultvalue6 = toolbar.DockedPosition;
-			mdlGeneralModule.gf_SaveRegSetting(ref argsection6, ref argkey6, ref argvalue6, ref argdefaultvalue6);
+			vKeyValue = toolbar.DockedPosition;
+			mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
 			// The position was boxed as the enum and may come back as another type, so it is
 			// converted through its integer value.
-			toolbar.DockedPosition = (Infragistics.Win.UltraWinToolbars.DockedPosition) System.Convert.ToInt32(argdefaultvalue6);
-			this.Name = argkey6;
+			toolbar.DockedPosition = (Infragistics.Win.UltraWinToolbars.DockedPosition) System.Convert.ToInt32(vKeyValue);
+			this.Name = strSectionName;
 			
-			string argsection7 = "AO2014";
-			string argkey7 = this.Name;
-			string argvalue7 = "kAutoFit";
+			strAppName = "AO2014";
+			strSectionName = this.Name;
+			strKeyName = "kAutoFit";
 			StateButtonTool autoFitTool = (StateButtonTool) TB.Tools["kAutoFit"];
-			object argdefaultvalue7 = autoFitTool.Checked;
-			mdlGeneralModule.gf_SaveRegSetting(ref argsection7, ref argkey7, ref argvalue7, ref argdefaultvalue7);
-			autoFitTool.Checked = System.Convert.ToBoolean(argdefaultvalue7);
-			this.Name = argkey7;
+			vKeyValue = autoFitTool.Checked;
+			mdlGeneralModule.gf_SaveRegSetting(ref strAppName, ref strSectionName, ref strKeyName, ref vKeyValue);
+			autoFitTool.Checked = System.Convert.ToBoolean(vKeyValue);
+			this.Name = strSectionName;
 			
 			System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default;
 		}
@@ -202,16 +204,12 @@ namespace AOQBSmartMatch2014
 				// On the Link tab only unlinking is offered, and on the UnLink tab only linking is
 				// offered. Only the UnLink tab resizes its grids.
 				case "Link":
-					UltraToolbarsManager setupmenu = this.TB;
-					setupmenu.Tools["kLink"].SharedProps.Enabled = false;
-					setupmenu.Tools["kUnLink"].SharedProps.Enabled = true;
-					setupmenu = null;
+					this.TB.Tools["kLink"].SharedProps.Enabled = false;
+					this.TB.Tools["kUnLink"].SharedProps.Enabled = true;
 					break;
 				case "UnLink":
-					UltraToolbarsManager setupmenu1 = this.TB;
-					setupmenu1.Tools["kLink"].SharedProps.Enabled = true;
-					setupmenu1.Tools["kUnLink"].SharedProps.Enabled = false;
-					setupmenu1 = null;
+					this.TB.Tools["kLink"].SharedProps.Enabled = true;
+					this.TB.Tools["kUnLink"].SharedProps.Enabled = false;
 					this.subResizeGrids();
 					break;
 			}
@@ -230,9 +228,7 @@ namespace AOQBSmartMatch2014
 						// A failure to open the support page is caught and discarded so the form
 						// stays open.
 						System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("http://www.vendor.example/support.htm"));
-					} catch (System.Exception exc) {
-						ProjectData.SetProjectError(exc);
-						ProjectData.ClearProjectError();
+					} catch (System.Exception) {
 					}
 					break;
 				case "kAutoFit":
@@ -288,17 +284,15 @@ namespace AOQBSmartMatch2014
 		
 		private void subRefreshGrids()
 		{
-			bool flag;
+			bool blnActiveOnly;
 			
-			UltraToolbarsManager setupmenu = this.TB;
 			// Refresh and the module list are disabled while data loads so neither can start
 			// another load or switch modules mid-load. They are enabled again at the end, also when
 			// something in between throws.
-			setupmenu.Tools["kRefresh"].SharedProps.Enabled = false;
-			setupmenu.Tools["kData"].SharedProps.Enabled = false;
-			setupmenu = null;
+			this.TB.Tools["kRefresh"].SharedProps.Enabled = false;
+			this.TB.Tools["kData"].SharedProps.Enabled = false;
 			try {
-				string cMode = ((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim();
+				string cMode = ((ComboBoxTool) TB.Tools["kData"]).Text.Trim();
 				// Text that matches none of these cases leaves dmSelected unchanged, so the previous
 				// module is loaded again.
 				switch (cMode) {
@@ -345,42 +339,40 @@ namespace AOQBSmartMatch2014
 					// A stored setting that is an empty string counts as false. Any other value goes
 					// through Convert.ToBoolean, which throws if the text is not "True" or "False" in
 					// any case.
-					if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-						flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)));
+					if (StringType.StrCmp(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)));
 					}
 					else {
-						flag = false;
+						blnActiveOnly = false;
 					}
-					this.chkAOMActive.Checked = flag;
+					this.chkAOMActive.Checked = blnActiveOnly;
 					// The handler is called directly because setting Checked to its current value does
 					// not raise the event. It is passed the box as sender, with null event args.
 					this.chkAOMActive_CheckedChanged(this.chkAOMActive, null);
 				}
 				if (this.gbAOAUnmatch.Visible) {
-					if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-						flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)));
+					if (StringType.StrCmp(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)));
 					}
 					else {
-						flag = false;
+						blnActiveOnly = false;
 					}
-					this.chkAOUMActive.Checked = flag;
+					this.chkAOUMActive.Checked = blnActiveOnly;
 					// The same handler serves all three boxes, with the box as sender.
 					this.chkAOMActive_CheckedChanged(this.chkAOUMActive, null);
 				
-					if (StringType.StrCmp(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-						flag = System.Convert.ToBoolean(clsProcs.funGetDbValue(((TextBoxTool) ((ComboBoxTool) TB.Tools["kData"])).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)));
+					if (StringType.StrCmp(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)));
 					}
 					else {
-						flag = false;
+						blnActiveOnly = false;
 					}
-					this.chkQBUMActive.Checked = flag;
+					this.chkQBUMActive.Checked = blnActiveOnly;
 					this.chkAOMActive_CheckedChanged(this.chkQBUMActive, null);
 				}
 			} finally {
-				UltraToolbarsManager setupmenu1 = this.TB;
-				setupmenu1.Tools["kRefresh"].SharedProps.Enabled = true;
-				setupmenu1.Tools["kData"].SharedProps.Enabled = true;
-				setupmenu1 = null;
+				this.TB.Tools["kRefresh"].SharedProps.Enabled = true;
+				this.TB.Tools["kData"].SharedProps.Enabled = true;
 			}
 		}
 		
