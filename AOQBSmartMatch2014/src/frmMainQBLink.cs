@@ -339,8 +339,8 @@ namespace AOQBSmartMatch2014
 					// A stored setting that is an empty string counts as false. Any other value goes
 					// through Convert.ToBoolean, which throws if the text is not "True" or "False" in
 					// any case.
-					if (StringType.StrCmp(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)));
+					if (StringType.StrCmp(clsProcs.funGetDbValue(cMode, "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(cMode, "chkAOMActive_ACTIVE", "", System.Convert.ToString(false)));
 					}
 					else {
 						blnActiveOnly = false;
@@ -351,8 +351,8 @@ namespace AOQBSmartMatch2014
 					this.chkAOMActive_CheckedChanged(this.chkAOMActive, null);
 				}
 				if (this.gbAOAUnmatch.Visible) {
-					if (StringType.StrCmp(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)));
+					if (StringType.StrCmp(clsProcs.funGetDbValue(cMode, "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(cMode, "chkAOUMActive_ACTIVE", "", System.Convert.ToString(false)));
 					}
 					else {
 						blnActiveOnly = false;
@@ -361,8 +361,8 @@ namespace AOQBSmartMatch2014
 					// The same handler serves all three boxes, with the box as sender.
 					this.chkAOMActive_CheckedChanged(this.chkAOUMActive, null);
 				
-					if (StringType.StrCmp(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
-						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(((ComboBoxTool) TB.Tools["kData"]).Text.Trim(), "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)));
+					if (StringType.StrCmp(clsProcs.funGetDbValue(cMode, "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)), string.Empty, false) != 0) {
+						blnActiveOnly = System.Convert.ToBoolean(clsProcs.funGetDbValue(cMode, "chkQBUMActive_ACTIVE", "", System.Convert.ToString(false)));
 					}
 					else {
 						blnActiveOnly = false;
